@@ -108,8 +108,8 @@ Public Class Form1
             For i = 0 To .FileNames.Length - 1
                 result = result & .FileNames(i) & vbNewLine
             Next
-            ' 1 is DialogResult.OK; on any other result the collected names are discarded.
-            If n <> 1 Then
+            ' On any result other than OK the collected names are discarded.
+            If n <> DialogResult.OK Then
                 result = ""
             End If
         End With
