@@ -17,7 +17,7 @@ Public Class Form1
         Dim n, i As Integer
         Dim writer As System.IO.StreamWriter
         Dim arr() As String
-        Dim taging As String
+        Dim quotedValue As String
         Dim tag As String
         Dim value As String
         Dim tagText As String
@@ -49,11 +49,11 @@ Public Class Form1
                 If n > 0 Then
                     ' Assumes lines shaped like title = "Save": one character before the = and
                     ' space plus quote after it are dropped. For that 14-character line n is 7,
-                    ' tag is "title", taging is the 5 characters Save" and value is Save. An = in
+                    ' tag is "title", quotedValue is the 5 characters Save" and value is Save. An = in
                     ' the first column or an empty value throws.
                     tag = Strings.Left(LCase(arr(i)), n - 2)
-                    taging = Strings.Right(arr(i), arr(i).Length - n - 2)
-                    value = Strings.Left(taging, taging.Length - 1)
+                    quotedValue = Strings.Right(arr(i), arr(i).Length - n - 2)
+                    value = Strings.Left(quotedValue, quotedValue.Length - 1)
                     Select Case tag
                         Case "type"
                             tagType = value
