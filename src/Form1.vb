@@ -13,7 +13,7 @@ Public Class Form1
 
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim pa As String
+        Dim fileNames As String
         Dim n, i As Integer
         Dim writer As System.IO.StreamWriter
         Dim arr() As String
@@ -71,20 +71,20 @@ Public Class Form1
         Next
         arr = Nothing
 
-        ' Type values are case-sensitive; any other type leaves pa empty, so an empty line is
-        ' written.
+        ' Type values are case-sensitive; any other type leaves fileNames empty, so an empty
+        ' line is written.
         Select Case tagType
             Case "open"
-                pa = GetFileNames(OpenFileDialog1)
+                fileNames = GetFileNames(OpenFileDialog1)
             Case "save"
                 ' Clearing the flags keeps GetFileNames from setting Multiselect on the save
                 ' dialog through late binding.
                 tagFlags = ""
-                pa = GetFileNames(SaveFileDialog1)
+                fileNames = GetFileNames(SaveFileDialog1)
         End Select
 
         writer = New System.IO.StreamWriter(AppPath & SelectedFiles, False)
-        writer.WriteLine(pa)
+        writer.WriteLine(fileNames)
         writer.Close()
 
         End
